@@ -196,7 +196,7 @@ Public Class TorlaTor
          + (storedetailnode.Attributes("Address2").Value.Length)) > 39 Then
                     lineWidth = (storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40).Length) _
          + (storedetailnode.Attributes("Address2").Value.Length)
-                    strData2 = (storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40) & "," & storedetailnode.Attributes("Address2").Value).Substring(40, lineWidth - 40)
+                    strData2 = (storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40) & "," & storedetailnode.Attributes("Address2").Value).Substring(40, lineWidth - 39)
 
                     If storedetailnode.Attributes("Address3") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address3").Value) <> "" Then strData2 = strData2 & Left("," & storedetailnode.Attributes("Address3").Value, 40)
 
@@ -208,8 +208,7 @@ Public Class TorlaTor
         + (storedetailnode.Attributes("Address3").Value.Length)) > 39 Then
                     lineWidth = (storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40).Length) _
         + (storedetailnode.Attributes("Address3").Value.Length)
-                    strData2 = (storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40) & "," & storedetailnode.Attributes("Address3").Value).Substring(40, lineWidth - 40)
-                    strData2 = strData2 & Left(strData2 & "," & storedetailnode.Attributes("Address3").Value, 40)
+                    strData2 = (storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40) & "," & storedetailnode.Attributes("Address3").Value).Substring(40, lineWidth - 39)
                 End If
             Else
                 If storedetailnode.Attributes("Address3") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address3").Value) <> "" Then
