@@ -174,7 +174,7 @@ Public Class TorlaTor
 
             If Trim(strData2) <> "" Then temp = Trim(strData2) & vbNewLine
             strData2 = ""
-            If storedetailnode.Attributes("Address1").Value.Length > 39 Then
+            If storedetailnode.Attributes("Address1") IsNot Nothing AndAlso storedetailnode.Attributes("Address1").Value.Length > 39 Then
                 If storedetailnode.Attributes("Address2") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address2").Value) <> "" Then
                     strData2 = Left(storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40) & "," & storedetailnode.Attributes("Address2").Value, 40)
                     addcount = "1"
