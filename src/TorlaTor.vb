@@ -200,6 +200,8 @@ Public Class TorlaTor
 
                     If storedetailnode.Attributes("Address3") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address3").Value) <> "" Then strData2 = strData2 & Left("," & storedetailnode.Attributes("Address3").Value, 40)
 
+                ElseIf storedetailnode.Attributes("Address3") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address3").Value) <> "" Then
+                    strData2 = Left(storedetailnode.Attributes("Address3").Value, 39)
                 End If
 
 

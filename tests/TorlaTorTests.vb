@@ -45,6 +45,8 @@ Public Class TorlaTorTests
                         "o Road,Opposite Devaraja Market, Near Cl," & vbCrLf &
                         "ock Tower,                              " & vbCrLf &
                         "Mysuru" & vbCrLf, Print("2", "B", "1", "2026-12-02"))
+        Assert.Contains("d,Vijayanagar,                          " & vbCrLf &
+                        "Near Chamundi Circle,                   " & vbCrLf, Print("3", "C", "1", "2026-12-02"))
     End Sub
 
     <Fact>
