@@ -88,8 +88,8 @@ Public Class TorlaTor
             ParamTable.Add("BNumber", Me.Print_TransactionNumber)
             ParamTable.Add("SCode", Me.Print_StoreCode)
             If Me.Print_Type.Substring(0, 3) = "Tes" Then
-                PrintMode = CType(Me.Print_Type.Split("|"), String())(0)
-                PrinterId = CType(Me.Print_Type.Split("|"), String())(1)
+                PrintMode = Me.Print_Type.Split("|")(0)
+                PrinterId = Me.Print_Type.Split("|")(1)
                 Me.Print_Type = "TestPrint"
             End If
             ErrChk = 2
@@ -400,11 +400,11 @@ Public Class TorlaTor
 
             sStreamWriter.WriteLine(strData)
             strData = ""
-            strData = strData & Chr(27) & "E" & Chr(1) & "Total Items : " & Chr(27) & "F" & Headernode.Attributes("TotalItems").Value.ToString.PadRight(3) & Chr(27) & "E" & Chr(1) & "Discount ".PadLeft(14) & Chr(27) & "F" & Headernode.Attributes("DiscountAmount").Value.ToString.PadLeft(9) & vbNewLine
+            strData = strData & Chr(27) & "E" & Chr(1) & "Total Items : " & Chr(27) & "F" & Headernode.Attributes("TotalItems").Value.PadRight(3) & Chr(27) & "E" & Chr(1) & "Discount ".PadLeft(14) & Chr(27) & "F" & Headernode.Attributes("DiscountAmount").Value.PadLeft(9) & vbNewLine
             If CType(storedetailnode.Attributes("DealerType").Value, Double) = 1 Then
-                strData = strData & "".PadLeft(22) & Chr(27) & "E" & Chr(1) & "Tax ".PadRight(9) & Chr(27) & "F" & Headernode.Attributes("TotalVAT").Value.ToString.PadLeft(9) & vbNewLine
+                strData = strData & "".PadLeft(22) & Chr(27) & "E" & Chr(1) & "Tax ".PadRight(9) & Chr(27) & "F" & Headernode.Attributes("TotalVAT").Value.PadLeft(9) & vbNewLine
             End If
-            strData = strData & Left(strData2, 22).PadRight(22) & Chr(27) & "E" & Chr(1) & "Net Amt ".PadRight(9) & Chr(27) & "F" & Headernode.Attributes("BillAmount").Value.ToString.PadLeft(9) & vbNewLine
+            strData = strData & Left(strData2, 22).PadRight(22) & Chr(27) & "E" & Chr(1) & "Net Amt ".PadRight(9) & Chr(27) & "F" & Headernode.Attributes("BillAmount").Value.PadLeft(9) & vbNewLine
             sStreamWriter.Write(strData)
             If CType(storedetailnode.Attributes("DealerType").Value, Double) = 1 Then
                 strData = ""
@@ -446,9 +446,9 @@ Public Class TorlaTor
 
                 Dim sr As New StreamReader(temppath)
                 Try
-                    strstring = sr.ReadToEnd().Replace(vbLf, " ").ToString().Split(vbCr)
+                    strstring = sr.ReadToEnd().Replace(vbLf, " ").Split(vbCr)
                 Finally
-                    If sr IsNot Nothing Then DirectCast(sr, IDisposable).Dispose()
+                    If sr IsNot Nothing Then sr.Dispose()
 
                 End Try
 
