@@ -119,7 +119,6 @@ Public Class TorlaTor
             StoreXml = ""
             ErrChk = 6
             StoreXml = BillPrintHelper.GetBillCopyDetail4Print(Con, ParamTable, 2)
-            Detail2 = BillPrintHelper.GetBillCopyDetail4Print(Con, ParamTable, 2)
             ErrChk = 7
             If StoreXml Is Nothing Or StoreXml = "No Record Found" Or StoreXml = "" Then Throw New ApplicationException("Invalid Detail - ssp_BillCopyDetail4Print")
             If StoreXml.Contains("<BillInfo>") Then
