@@ -168,36 +168,36 @@ Public Class TorlaTor
             temp = ""
             tempstr = ""
             If storedetailnode.Attributes("Address1") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address1").Value) <> "" Then
-                strData2 = (Left(storedetailnode.Attributes("Address1").Value, 40) & ",").PadRight(40) 'Store Address 1
+                strData2 = (Left(storedetailnode.Attributes("Address1").Value, printlimit) & ",").PadRight(printlimit) 'Store Address 1
             End If
 
             If Trim(strData2) <> "" Then temp = Trim(strData2) & vbNewLine
             strData2 = ""
             If storedetailnode.Attributes("Address1") IsNot Nothing AndAlso storedetailnode.Attributes("Address1").Value.Length > 39 Then
                 If storedetailnode.Attributes("Address2") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address2").Value) <> "" Then
-                    strData2 = Left(storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40) & "," & storedetailnode.Attributes("Address2").Value, 40)
+                    strData2 = Left(storedetailnode.Attributes("Address1").Value.Substring(printlimit, storedetailnode.Attributes("Address1").Value.Length - printlimit) & "," & storedetailnode.Attributes("Address2").Value, printlimit)
                     addcount = "1"
                 ElseIf storedetailnode.Attributes("Address3") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address3").Value) <> "" Then
-                    strData2 = Left(storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40) & "," & storedetailnode.Attributes("Address3").Value, 40)
+                    strData2 = Left(storedetailnode.Attributes("Address1").Value.Substring(printlimit, storedetailnode.Attributes("Address1").Value.Length - printlimit) & "," & storedetailnode.Attributes("Address3").Value, printlimit)
                     addcount = "2"
                 Else
-                    strData2 = storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40)
+                    strData2 = storedetailnode.Attributes("Address1").Value.Substring(printlimit, storedetailnode.Attributes("Address1").Value.Length - printlimit)
                 End If
             Else
                 If storedetailnode.Attributes("Address2") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address2").Value) <> "" Then
                     strData2 = Left(storedetailnode.Attributes("Address2").Value, 39)
                 End If
             End If
-            If Trim(strData2) <> "" Then temp = temp & (Trim(strData2) & ",").PadRight(40) & vbNewLine
+            If Trim(strData2) <> "" Then temp = temp & (Trim(strData2) & ",").PadRight(printlimit) & vbNewLine
             strData2 = ""
             If addcount = "1" Then
-                If ((storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40).Length) _
+                If ((storedetailnode.Attributes("Address1").Value.Substring(printlimit, storedetailnode.Attributes("Address1").Value.Length - printlimit).Length) _
          + (storedetailnode.Attributes("Address2").Value.Length)) > 39 Then
-                    lineWidth = (storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40).Length) _
+                    lineWidth = (storedetailnode.Attributes("Address1").Value.Substring(printlimit, storedetailnode.Attributes("Address1").Value.Length - printlimit).Length) _
          + (storedetailnode.Attributes("Address2").Value.Length)
-                    strData2 = (storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40) & "," & storedetailnode.Attributes("Address2").Value).Substring(40, lineWidth - 39)
+                    strData2 = (storedetailnode.Attributes("Address1").Value.Substring(printlimit, storedetailnode.Attributes("Address1").Value.Length - printlimit) & "," & storedetailnode.Attributes("Address2").Value).Substring(printlimit, lineWidth - 39)
 
-                    If storedetailnode.Attributes("Address3") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address3").Value) <> "" Then strData2 = strData2 & Left("," & storedetailnode.Attributes("Address3").Value, 40)
+                    If storedetailnode.Attributes("Address3") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address3").Value) <> "" Then strData2 = strData2 & Left("," & storedetailnode.Attributes("Address3").Value, printlimit)
 
                 ElseIf storedetailnode.Attributes("Address3") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address3").Value) <> "" Then
                     strData2 = Left(storedetailnode.Attributes("Address3").Value, 39)
@@ -205,24 +205,24 @@ Public Class TorlaTor
 
 
             ElseIf addcount = "2" Then
-                If ((storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40).Length) _
+                If ((storedetailnode.Attributes("Address1").Value.Substring(printlimit, storedetailnode.Attributes("Address1").Value.Length - printlimit).Length) _
         + (storedetailnode.Attributes("Address3").Value.Length)) > 39 Then
-                    lineWidth = (storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40).Length) _
+                    lineWidth = (storedetailnode.Attributes("Address1").Value.Substring(printlimit, storedetailnode.Attributes("Address1").Value.Length - printlimit).Length) _
         + (storedetailnode.Attributes("Address3").Value.Length)
-                    strData2 = (storedetailnode.Attributes("Address1").Value.Substring(40, storedetailnode.Attributes("Address1").Value.Length - 40) & "," & storedetailnode.Attributes("Address3").Value).Substring(40, lineWidth - 39)
+                    strData2 = (storedetailnode.Attributes("Address1").Value.Substring(printlimit, storedetailnode.Attributes("Address1").Value.Length - printlimit) & "," & storedetailnode.Attributes("Address3").Value).Substring(printlimit, lineWidth - 39)
                 End If
             Else
                 If storedetailnode.Attributes("Address3") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Address3").Value) <> "" Then
                     strData2 = Left(storedetailnode.Attributes("Address3").Value, 39)
                 End If
             End If
-            If Trim(strData2) <> "" Then temp = temp & (Trim(strData2) & ",").PadRight(40) & vbNewLine
+            If Trim(strData2) <> "" Then temp = temp & (Trim(strData2) & ",").PadRight(printlimit) & vbNewLine
             strData2 = ""
 
 
             If storedetailnode.Attributes("CityName") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("CityName").Value) <> "" Then
                 If storedetailnode.Attributes("Pincode") IsNot Nothing AndAlso Trim(storedetailnode.Attributes("Pincode").Value) <> "" Then
-                    temp = temp & (storedetailnode.Attributes("CityName").Value & " - " & storedetailnode.Attributes("Pincode").Value).PadRight(40) & vbNewLine
+                    temp = temp & (storedetailnode.Attributes("CityName").Value & " - " & storedetailnode.Attributes("Pincode").Value).PadRight(printlimit) & vbNewLine
                 Else
                     temp = temp & storedetailnode.Attributes("CityName").Value & vbNewLine  'City
 
@@ -235,10 +235,10 @@ Public Class TorlaTor
             strData = "": strData2 = "": temp = ""
             If storedetailnode.Attributes("Mobile") IsNot Nothing AndAlso storedetailnode.Attributes("Mobile").Value <> "" Then strData2 = storedetailnode.Attributes("Mobile").Value  'Mobile
             If Trim(strData2) <> "" Then
-                temp = temp & ("Phone : " & strData2).PadRight(40) & vbNewLine
+                temp = temp & ("Phone : " & strData2).PadRight(printlimit) & vbNewLine
 
             Else
-                temp = temp & "Phone :".PadRight(40) & vbNewLine
+                temp = temp & "Phone :".PadRight(printlimit) & vbNewLine
             End If
             If Trim(temp) <> "" Then strData = strData & temp
             sStreamWriter.Write(strData)
@@ -246,21 +246,21 @@ Public Class TorlaTor
             ErrChk = 11
             strData = "": strData2 = "": temp = ""
             If storedetailnode.Attributes("LandLine") IsNot Nothing AndAlso storedetailnode.Attributes("LandLine").Value <> "" Then strData2 = storedetailnode.Attributes("LandLine").Value  'LandLine
-            If Trim(strData2) <> "" Then temp = temp & ("LandLine Number : " & strData2).PadRight(40) & vbNewLine Else temp = temp & "LandLine Number :".PadRight(40) & vbNewLine
+            If Trim(strData2) <> "" Then temp = temp & ("LandLine Number : " & strData2).PadRight(printlimit) & vbNewLine Else temp = temp & "LandLine Number :".PadRight(printlimit) & vbNewLine
             If Trim(temp) <> "" Then strData = strData & temp
             sStreamWriter.Write(strData)
 
             ErrChk = 12
             strData = "": strData2 = "": temp = ""
             If storedetailnode.Attributes("Email") IsNot Nothing AndAlso storedetailnode.Attributes("Email").Value <> "" Then strData2 = storedetailnode.Attributes("Email").Value  'Email
-            If Trim(strData2) <> "" Then temp = temp & ("Email ID: " & Left(strData2, 40)).PadRight(40) & vbNewLine Else temp = temp & "Email ID:".PadRight(40) & vbNewLine
+            If Trim(strData2) <> "" Then temp = temp & ("Email ID: " & Left(strData2, printlimit)).PadRight(printlimit) & vbNewLine Else temp = temp & "Email ID:".PadRight(printlimit) & vbNewLine
             If Trim(temp) <> "" Then strData = strData & temp
             sStreamWriter.Write(strData)
 
             ErrChk = 13
             strData = "": strData2 = "": temp = ""
             If storedetailnode.Attributes("DLNumber") IsNot Nothing AndAlso storedetailnode.Attributes("DLNumber").Value <> "" Then strData2 = Left(storedetailnode.Attributes("DLNumber").Value, 30)  'Dltin
-            If Trim(strData2) <> "" Then temp = temp & ("DL No. : " & strData2).PadRight(40) & vbNewLine Else temp = temp & "DL No. :".PadRight(40) & vbNewLine
+            If Trim(strData2) <> "" Then temp = temp & ("DL No. : " & strData2).PadRight(printlimit) & vbNewLine Else temp = temp & "DL No. :".PadRight(printlimit) & vbNewLine
             If Trim(temp) <> "" Then strData = strData & temp
             sStreamWriter.Write(strData)
 
@@ -268,10 +268,10 @@ Public Class TorlaTor
             ErrChk = 14
             strData = "": strData2 = "": temp = ""
             If Headernode.Attributes("StoreGSTIN") IsNot Nothing AndAlso Headernode.Attributes("StoreGSTIN").Value <> "" Then strData2 = Headernode.Attributes("StoreGSTIN").Value  'GSTIN
-            If Trim(strData2) <> "" Then temp = temp & ("GSTIN   : " & Left(strData2, 40)).PadRight(40) & vbNewLine Else temp = temp & "GSTIN   : ".PadRight(40) & vbNewLine
+            If Trim(strData2) <> "" Then temp = temp & ("GSTIN   : " & Left(strData2, printlimit)).PadRight(printlimit) & vbNewLine Else temp = temp & "GSTIN   : ".PadRight(printlimit) & vbNewLine
             strData2 = ""
             If storedetailnode.Attributes("CIN") IsNot Nothing AndAlso storedetailnode.Attributes("CIN").Value <> "" Then strData2 = storedetailnode.Attributes("CIN").Value  'CIN
-            If Trim(strData2) <> "" Then temp = temp & ("CIN   : " & Left(strData2, 40)).PadRight(40) & vbNewLine Else temp = temp & "CIN   : ".PadRight(40) & vbNewLine
+            If Trim(strData2) <> "" Then temp = temp & ("CIN   : " & Left(strData2, printlimit)).PadRight(printlimit) & vbNewLine Else temp = temp & "CIN   : ".PadRight(printlimit) & vbNewLine
             If Trim(temp) <> "" Then strData = strData & temp
             strData = strData & TermStr & vbNewLine
             sStreamWriter.Write(strData)
@@ -294,7 +294,7 @@ Public Class TorlaTor
             End If
             Dim PrintTime As Date = Now
             strData = "": temp = "": strData2 = ""
-            If Trim(Print_TransactionSeries & CType(Print_TransactionNumber, String)) <> "" Then strData2 = strData2 + ("Bill No :" & Print_TransactionSeries & CType(Print_TransactionNumber, String)).PadRight(40) 'Billno
+            If Trim(Print_TransactionSeries & CType(Print_TransactionNumber, String)) <> "" Then strData2 = strData2 + ("Bill No :" & Print_TransactionSeries & CType(Print_TransactionNumber, String)).PadRight(printlimit) 'Billno
             If Trim(strData2) <> "" Then strData = strData & (strData2 & vbNewLine)
             sStreamWriter.Write(strData)
             strData = "": temp = "": strData2 = ""
@@ -304,21 +304,21 @@ Public Class TorlaTor
             sStreamWriter.Write(strData)
             ErrChk = 16
             strData = "": temp = "": strData2 = ""
-            If Headernode.Attributes("CustomerName") IsNot Nothing AndAlso Headernode.Attributes("CustomerName").Value <> "" Then strData2 = strData2 & ("Patient Name :" & Headernode.Attributes("CustomerName").Value).PadRight(40) Else strData2 = strData2 & "Patient Name :" 'Cutomer Name
+            If Headernode.Attributes("CustomerName") IsNot Nothing AndAlso Headernode.Attributes("CustomerName").Value <> "" Then strData2 = strData2 & ("Patient Name :" & Headernode.Attributes("CustomerName").Value).PadRight(printlimit) Else strData2 = strData2 & "Patient Name :" 'Cutomer Name
             If Trim(strData2) <> "" Then strData = strData & (strData2 & vbNewLine)
             sStreamWriter.Write(strData)
             ErrChk = 16.1
             strData = "": temp = "": strData2 = ""
-            If Headernode.Attributes("GSTNumber") IsNot Nothing AndAlso Headernode.Attributes("GSTNumber").Value <> "" Then strData2 = strData2 & ("GSTIN        :" & Headernode.Attributes("GSTNumber").Value).PadRight(40) Else strData2 = strData2 & "GSTIN        :"
+            If Headernode.Attributes("GSTNumber") IsNot Nothing AndAlso Headernode.Attributes("GSTNumber").Value <> "" Then strData2 = strData2 & ("GSTIN        :" & Headernode.Attributes("GSTNumber").Value).PadRight(printlimit) Else strData2 = strData2 & "GSTIN        :"
             If Trim(strData2) <> "" Then strData = strData & (strData2 & vbNewLine)
             sStreamWriter.Write(strData)
 
             ErrChk = 17
             strData = "": temp = "": strData2 = ""
-            If Headernode.Attributes("Address1") IsNot Nothing AndAlso Headernode.Attributes("Address1").Value <> "" Then strData2 = strData2 & "Patient Address :" & Headernode.Attributes("Address1").Value Else strData2 = strData2 & "Patient Address :".PadRight(40) 'Cutomer Address1
+            If Headernode.Attributes("Address1") IsNot Nothing AndAlso Headernode.Attributes("Address1").Value <> "" Then strData2 = strData2 & "Patient Address :" & Headernode.Attributes("Address1").Value Else strData2 = strData2 & "Patient Address :".PadRight(printlimit) 'Cutomer Address1
             If Headernode.Attributes("Address2") IsNot Nothing AndAlso Headernode.Attributes("Address2").Value <> "" Then strData2 = strData2 & " " & Headernode.Attributes("Address2").Value 'Customer Address2
             If Headernode.Attributes("Address3") IsNot Nothing AndAlso Headernode.Attributes("Address3").Value <> "" Then strData2 = strData2 & " " & Headernode.Attributes("Address3").Value 'Customer address 3
-            strData2 = Trim(Left(strData2, 38)).PadRight(40) 'Customer address
+            strData2 = Trim(Left(strData2, 38)).PadRight(printlimit) 'Customer address
             If Trim(strData2) <> "" Then strData = strData & (strData2 & vbNewLine)
             sStreamWriter.Write(strData)
 
