@@ -38,7 +38,6 @@ Public Class TorlaTor
         Dim xmlstore As XmlDocument, storedetailnode As XmlNode
         'xml close
         Dim StoreXml As String = ""
-        Dim Detail2 As String = ""
         Dim sale As DataSet
         Dim strData As String, strData2 As String
         Dim temp As String, temp2 As String
